@@ -17,6 +17,7 @@ Public Enum ResultCodes
     OK = 0
     NGCCNotPresent = -1
     CompileError = -2
+    CatchErrorLoad = -101
     FatalErrors = -102
     Undefined = -999
 End Enum

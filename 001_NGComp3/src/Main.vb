@@ -11,6 +11,10 @@ Module Main
 
     Friend Property ProgramFile As String
 
+    Public Sub Main()
+        RunApplication()
+    End Sub
+
     <STAThread()>
     Public Sub RunApplication()
         Try

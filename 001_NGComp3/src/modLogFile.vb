@@ -42,18 +42,6 @@ Module modLogFile
         TRCE
     End Enum
 
-#Region "INI Files Functions"
-    ''' <summary>
-    ''' These are the ANSI variants; this one takes an IntPtr, so the caller must allocate and free
-    ''' the unmanaged buffer.
-    ''' </summary>
-    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedBuffer As IntPtr, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-    Private Declare Function GetPrivateProfileSection Lib "kernel32" Alias "GetPrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-    Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lplFilename As String) As Integer
-    Private Declare Function WritePrivateProfileSection Lib "kernel32" Alias "WritePrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
-
-#End Region
-
     ''' <summary>
     ''' Log every Logtext with the function newLogEvent into one file
     ''' </summary>

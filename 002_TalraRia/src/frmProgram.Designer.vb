@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class frmMain
+Partial Class frmProgram
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.
@@ -22,7 +22,7 @@ Partial Class frmMain
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmMain))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmProgram))
         Me.gpbConfigFile = New System.Windows.Forms.GroupBox()
         Me.txbConfigType = New System.Windows.Forms.TextBox()
         Me.Label3 = New System.Windows.Forms.Label()
@@ -461,8 +461,8 @@ Partial Class frmMain
         Me.KeyPreview = True
         Me.MainMenuStrip = Me.MenuStrip1
         Me.MinimumSize = New System.Drawing.Size(482, 469)
-        Me.Name = "frmMain"
-        Me.Text = "frmMain"
+        Me.Name = "frmProgram"
+        Me.Text = "frmProgram"
         Me.gpbConfigFile.ResumeLayout(False)
         Me.gpbConfigFile.PerformLayout()
         Me.gpbOutput.ResumeLayout(False)

@@ -6,37 +6,23 @@ Imports System.IO
 Imports System.Environment
 
 ''' <summary>
-''' Main window. It lists the compilation lines of the library configuration in a grid, writes the
-''' selection back to the program file on close and starts compilation.
+''' Tab of the main window for one program file. It lists the compilation lines of the library
+''' configuration in a grid, writes the selection back to the program file on close and starts
+''' compilation.
 ''' </summary>
-Public Class frmMain
+Public Class frmProgram
 
     ''' <summary>
-    ''' Set once by setFiles from the PG5= argument. It gets 0 when that argument is missing or
-    ''' lacks five digits.
+    ''' The PG5 installation the main window found from its PG5= argument.
     ''' </summary>
     Friend ReadOnly Property PG5Vers As PG5Version
-    ''' <summary>
-    ''' True whenever any argument starts with PG5=, even if its digits are malformed. Without it
-    ''' Load refuses to run.
-    ''' </summary>
-    Friend ReadOnly Property PG5AddOn As Boolean
-    ''' <summary>
-    ''' Non-empty only when an argument follows -cpt. Load then encrypts that file and closes
-    ''' instead of opening a configuration.
-    ''' </summary>
-    Friend ReadOnly Property CryptThisFile As String = ""
     Friend Property Definition As ClassDefinition
+    ''' <summary>The program file (.ngcf) this tab works on.</summary>
+    Private ProgramFile As String
 
     Private _FormLoading As Boolean
     Private _ConfigOK As Boolean
     Private fSelector As frmSelectLibrary
-    Private fCompile As frmCompiler
-    ''' <summary>
-    ''' Starts True so the first Activated event, at startup, is not taken as a click to forward.
-    ''' CompileConfig sets it again before showing the compiler dialog.
-    ''' </summary>
-    Private first_run As Boolean = True
 
 #Region "Form & Controls"
 
@@ -44,12 +30,17 @@ Public Class frmMain
 
 #Region "Form Load - Handling"
 
-    Public Sub New()
+    Public Sub New(ByVal sFile As String, ByVal PG5Vers As PG5Version)
         ' This call is required by the designer.
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        modDeclaration.GlobalSettings = New ClassSettings()
+        ' The main window has already set up the log, read the settings and found PG5; the tab
+        ' works on the file it was given.
+        ProgramFile = sFile
+        _PG5Vers = PG5Vers
+        ' The main window previews F1 to F3 for the selected tab, so the tab does not as well.
+        Me.KeyPreview = False
         ' Stays False until library info has been read. It alone decides whether the compile
         ' controls are enabled and whether F2 compiles.
         _ConfigOK = False
@@ -66,138 +57,85 @@ Public Class frmMain
             ' Makes CellValueChanged ignore the grid fill done by loadConfig. It is reset in
             ' Finally, so an error or Exit Sub cannot leave it set.
             _FormLoading = True
-            ' Must run first. It parses the command line and sets sDisplayName, the log file and
-            ' the settings path that everything below uses.
-            If Not setFiles() Then
-                MessageBox.Show("Unable to setup basic environment", "NG-Configurator 3", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Exit Sub
-            End If
-            Me.Text = sDisplayName & " " & sDisplayVersion
-            newLogEvent(LogTypes.SYST, "****************", "")
-            newLogEvent(LogTypes.SYST, "Starting " & sDisplayName & " version " & sDisplayVersion, "")
-            '--------------
-            If CryptThisFile.Length > 0 Then
-                newLogEvent(LogTypes.SYST, "Launched with -cpt parameter; encrypt file '" & CryptThisFile & "'", "")
-                Dim einf As String = ""
-                Dim chk As ClassBINI = New ClassBINI(CryptThisFile, False)
-                If chk.encryptFile(einf) Then
-                    MessageBox.Show(einf, sDisplayVersion, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Dim xlver As Integer
+            ' A missing Excel only warns. Loading continues and the compile controls are not
+            ' disabled by it.
+            If GlobalSettings.Excel_SaveBeforeCompile Then
+                xlver = ClassExcelApplication.testExcelApplication
+                If xlver >= 12 Then
+                    newLogEvent(LogTypes.SYST, "Excel version found is: " & CStr(xlver), "")
                 Else
-                    MessageBox.Show(einf, sDisplayVersion, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show("The option 'Save Configuration file before compilation' is set, but no Excel was found." & vbNewLine & "Please make sure you have installed Microsoft Excel, or disable the option'Save Configuration file before compilation'.", sDisplayName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    newLogEvent(LogTypes.WARN, "It seems that the Excel application is missing! (disable option 'Save Configuration file before compilation')", "")
                 End If
-                Me.Close()
             Else
-                '--------------
-                '- Reading of the GlobalSettings
-                If GlobalSettings.readFromFile() Then
-                    newLogEvent(LogTypes.SYST, "Application settings OK", "")
-                Else
-                    newLogEvent(LogTypes.EROR, "Failed to read application settings", "")
+                newLogEvent(LogTypes.INFO, "No Check for Excel because SaveBeforeCompile is disabled", "")
+            End If
+            '--------------
+            '- (reading and) Checking Program file
+            If File.Exists(ProgramFile) Then
+                Dim fi As FileInfo = New FileInfo(ProgramFile)
+                ' A file shorter than 10 bytes counts as empty. Deleting it sends the user
+                ' through the same template selection as a missing file.
+                If fi.Length < 10 Then
+                    newLogEvent(LogTypes.INFO, "Empty Program file detected, removing it", "")
+                    File.Delete(ProgramFile)
                 End If
-                '--------------
-                If Me.PG5AddOn Then
-                    If Me.PG5Vers.Version.Length > 0 Then
-                        newLogEvent(LogTypes.SYST, "Launched as PG5 Add-on from PG5 version '" & _PG5Vers.Version & "' for user '" & _PG5Vers.UserName & "'", "")
-                    Else
-                        newLogEvent(LogTypes.EROR, "Launched as PG5 Add-on but PG5 executable could not be found for PG5 version '" & _PG5Vers.IntVers & "'", "")
-                    End If
-                    newLogEvent(LogTypes.INFO, "Scanning for Library definition files", "")
-                    If Me.PG5Vers.ScanProjectLibraries(ProgramFile) Then
-                    End If
-                    If _PG5Vers.UseLibrariesList Then
-                        newLogEvent(LogTypes.INFO, "Found " & Me.PG5Vers.Libraries.Count & " Library definition files specified in saia5pj file", "")
-                    Else
-                        newLogEvent(LogTypes.INFO, "Using default libraries from PG5 installation", "")
-                    End If
+            End If
+            If Not File.Exists(ProgramFile) Then
+                newLogEvent(LogTypes.WARN, "Passed program file '" & ProgramFile & "' does not exist", "")
+                newLogEvent(LogTypes.INFO, "Prompting user for required application", "")
+                fSelector = New frmSelectLibrary(Me.PG5Vers)
+                fSelector.ShowDialog()
+                ' On cancel no file is created. The checks below then log an error, Definition
+                ' stays Nothing and compile stays disabled.
+                If fSelector.DialogResult = Windows.Forms.DialogResult.OK Then
+                    newLogEvent(LogTypes.INFO, "User has chosen application " & fSelector.SelectedDefinition.AppName & " as new configuration", "")
+                    CreateNewProgram(fSelector.SelectedDefinition)
                 Else
-                    newLogEvent(LogTypes.SYST, "Launched stand-alone", "")
-                    MessageBox.Show("This application cannot be run as stand-alone application." & vbNewLine & "Please open PG5 and add a new file of type 'NG-Configuration' to your PG5 project", sDisplayName, MessageBoxButtons.OK, MessageBoxIcon.Information)
-                    newLogEvent(LogTypes.SYST, "Closing application. Good bye", "")
-                    Me.Close()
-                    Exit Sub
+                    newLogEvent(LogTypes.WARN, "User has not chosen an application!", "")
                 End If
-                '--------------
-                Dim xlver As Integer
-                ' A missing Excel only warns. Loading continues and the compile controls are not
-                ' disabled by it.
-                If GlobalSettings.Excel_SaveBeforeCompile Then
-                    xlver = ClassExcelApplication.testExcelApplication
-                    If xlver >= 12 Then
-                        newLogEvent(LogTypes.SYST, "Excel version found is: " & CStr(xlver), "")
-                    Else
-                        MessageBox.Show("The option 'Save Configuration file before compilation' is set, but no Excel was found." & vbNewLine & "Please make sure you have installed Microsoft Excel, or disable the option'Save Configuration file before compilation'.", sDisplayName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                        newLogEvent(LogTypes.WARN, "It seems that the Excel application is missing! (disable option 'Save Configuration file before compilation')", "")
-                    End If
-                Else
-                    newLogEvent(LogTypes.INFO, "No Check for Excel because SaveBeforeCompile is disabled", "")
-                End If
-                '--------------
-                '- (reading and) Checking Program file
+            End If
+            If ProgramFile.Length > 0 Then
                 If File.Exists(ProgramFile) Then
-                    Dim fi As FileInfo = New FileInfo(ProgramFile)
-                    ' A file shorter than 10 bytes counts as empty. Deleting it sends the user
-                    ' through the same template selection as a missing file.
-                    If fi.Length < 10 Then
-                        newLogEvent(LogTypes.INFO, "Empty Program file detected, removing it", "")
-                        File.Delete(ProgramFile)
-                    End If
-                End If
-                If Not File.Exists(ProgramFile) Then
-                    newLogEvent(LogTypes.WARN, "Passed program file '" & ProgramFile & "' does not exist", "")
-                    newLogEvent(LogTypes.INFO, "Prompting user for required application", "")
-                    fSelector = New frmSelectLibrary(Me.PG5Vers)
-                    fSelector.ShowDialog()
-                    ' On cancel no file is created. The checks below then log an error, Definition
-                    ' stays Nothing and compile stays disabled.
-                    If fSelector.DialogResult = Windows.Forms.DialogResult.OK Then
-                        newLogEvent(LogTypes.INFO, "User has chosen application " & fSelector.SelectedDefinition.AppName & " as new configuration", "")
-                        CreateNewProgram(fSelector.SelectedDefinition)
-                    Else
-                        newLogEvent(LogTypes.WARN, "User has not chosen an application!", "")
-                    End If
-                End If
-                If ProgramFile.Length > 0 Then
-                    If File.Exists(ProgramFile) Then
-                        newLogEvent(LogTypes.SYST, "Passed program file '" & ProgramFile & "'", "")
-                        Me.Definition = New ClassDefinition(ProgramFile)
-                        ' reading the program file
-                        If Me.Definition.readProgramFile Then
-                            newLogEvent(LogTypes.INFO, "Successfully read program file", "")
-                            ' An empty key means the program file carried no library key, so it is
-                            ' read from the configuration workbook instead.
-                            If Me.Definition.LibraryKey.Length = 0 Then
-                                '- if the library is not readed from the PG5 program file 
-                                Dim einf As String = ""
-                                If Me.Definition.getLibraryInfoFromConfigFile(einf) Then
-                                    newLogEvent(LogTypes.INFO, "Successfully read library info from configuration file", "")
-                                    _ConfigOK = True
-                                Else
-                                    MessageBox.Show("Failed to get Library Information file! Reason:" & vbNewLine & einf, sDisplayName, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                                    newLogEvent(LogTypes.EROR, "Error reading  read library info from configuration file: " & einf, "")
-                                End If
-                            Else
-                                newLogEvent(LogTypes.INFO, "Skip reading library info from configuration file because it was read from program file", "")
+                    newLogEvent(LogTypes.SYST, "Passed program file '" & ProgramFile & "'", "")
+                    Me.Definition = New ClassDefinition(ProgramFile)
+                    ' reading the program file
+                    If Me.Definition.readProgramFile Then
+                        newLogEvent(LogTypes.INFO, "Successfully read program file", "")
+                        ' An empty key means the program file carried no library key, so it is
+                        ' read from the configuration workbook instead.
+                        If Me.Definition.LibraryKey.Length = 0 Then
+                            '- if the library is not readed from the PG5 program file 
+                            Dim einf As String = ""
+                            If Me.Definition.getLibraryInfoFromConfigFile(einf) Then
+                                newLogEvent(LogTypes.INFO, "Successfully read library info from configuration file", "")
                                 _ConfigOK = True
+                            Else
+                                MessageBox.Show("Failed to get Library Information file! Reason:" & vbNewLine & einf, sDisplayName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                newLogEvent(LogTypes.EROR, "Error reading  read library info from configuration file: " & einf, "")
                             End If
-                            newLogEvent(LogTypes.INFO, "Library key/type is: " & Me.Definition.LibraryKey, "")
-
                         Else
-                            newLogEvent(LogTypes.EROR, "Error reading configuration file", "")
+                            newLogEvent(LogTypes.INFO, "Skip reading library info from configuration file because it was read from program file", "")
+                            _ConfigOK = True
                         End If
+                        newLogEvent(LogTypes.INFO, "Library key/type is: " & Me.Definition.LibraryKey, "")
+
                     Else
-                        newLogEvent(LogTypes.EROR, "Passed program file '" & ProgramFile & "' does not exist", "")
+                        newLogEvent(LogTypes.EROR, "Error reading configuration file", "")
                     End If
                 Else
                     newLogEvent(LogTypes.EROR, "Passed program file '" & ProgramFile & "' does not exist", "")
                 End If
-                ' Definition is set whenever the program file existed, even when reading it
-                ' failed. Compile still stays disabled in that case because _ConfigOK is False.
-                If Not IsNothing(Me.Definition) Then
-                    loadConfig(Me.Definition)
-                End If
+            Else
+                newLogEvent(LogTypes.EROR, "Passed program file '" & ProgramFile & "' does not exist", "")
             End If
-            ' The early Exit Sub paths and any exception above skip this line, leaving header
-            ' clicks without the custom sorting.
+            ' Definition is set whenever the program file existed, even when reading it
+            ' failed. Compile still stays disabled in that case because _ConfigOK is False.
+            If Not IsNothing(Me.Definition) Then
+                loadConfig(Me.Definition)
+            End If
+            ' An exception above skips this line, leaving header clicks without the custom sorting.
             AddHandler dgvCLS.ColumnHeaderMouseClick, AddressOf dgSortColumns
         Catch ex As Exception
             newLogEvent(LogTypes.EROR, "frmMain_Load error: " & ex.Message, "")
@@ -210,75 +148,6 @@ Public Class frmMain
         End Try
 
     End Sub
-
-    Private Function setFiles() As Boolean
-        Try
-            '--------------------------------------------------------
-            Dim parts() As String
-            ' Only the first space-separated word of the company name becomes the folder under the
-            ' common application data directory.
-            parts = Split(Application.CompanyName, " ")
-            Dim companyname As String = parts(0)
-            Dim displayedname As String
-            displayedname = My.Application.Info.AssemblyName
-            sDisplayName = displayedname
-            ' Packs the version into one integer, e.g. 3.2.15 gives 3*1000000 + 2*1000 + 15 =
-            ' 3002015. Minor and build must stay below 1000 or the fields overlap.
-            iDisplayVersion = My.Application.Info.Version.Major * 1000000 + My.Application.Info.Version.Minor * 1000 + My.Application.Info.Version.Build
-            If My.Application.Info.Version.Revision = 0 Then
-                sDisplayVersion = String.Format("{0}.{1}.{2:000}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
-            Else
-                sDisplayVersion = String.Format("{0}.{1}.{2:000}.{3}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build, My.Application.Info.Version.Revision)
-            End If
-            '--------------
-            '- All files that need to be exchanged with other applications need to be in folder ProgramData
-            Dim dirProgramData As String = Path.Combine(Environment.GetFolderPath(SpecialFolder.CommonApplicationData), companyname)
-            dirProgramData = Path.Combine(dirProgramData, sDisplayName)
-            If Not Directory.Exists(dirProgramData) Then
-                Directory.CreateDirectory(dirProgramData)
-            End If
-            setLogFile(Path.Combine(dirProgramData, sDisplayName & ".log"), Path.Combine(dirProgramData, displayedname & ".bac"))
-            SettingsFile = Path.Combine(dirProgramData, "Settings.ini")
-            '--------------
-            '- reading of the commandline
-            ProgramFile = ""
-            Dim pg5VersNumber As Integer = 0
-            Dim CryptParam As Boolean = False
-            ' Once -cpt is seen, every later argument is taken as the file to encrypt, so the last
-            ' one wins. Among .ngcf arguments the last one also wins. Unknown arguments are
-            ' ignored.
-            For Each arg As String In My.Application.CommandLineArgs
-                If CryptParam Then
-                    _CryptThisFile = arg
-                ElseIf arg.EndsWith(".ngcf", StringComparison.OrdinalIgnoreCase) Then
-                    ProgramFile = arg
-                ElseIf arg.StartsWith("PG5=", StringComparison.OrdinalIgnoreCase) Then
-                    ' The pattern is anchored only at the start, so characters after the five
-                    ' digits are accepted and ignored.
-                    Dim m As Match = Regex.Match(arg, "^PG5=[0-9][0-9][0-9][0-9][0-9]")
-                    If m.Success Then
-                        ' Takes exactly the five characters after "PG5=", e.g. "PG5=12345x" gives
-                        ' 12345.
-                        pg5VersNumber = Val(arg.Substring(4, 5))
-                    End If
-                    _PG5AddOn = True
-                ElseIf arg.StartsWith("-cpt", StringComparison.OrdinalIgnoreCase) Then
-                    CryptParam = True
-                Else
-                    ' do nothing
-                End If
-            Next
-            '---------------------------------------------
-            _PG5Vers = New PG5Version(pg5VersNumber)
-            PG5Vers.setPG5Files()
-            '---------------------------------------------
-            Return True
-        Catch ex As Exception
-            ' Any failure here, such as a folder that cannot be created, makes Load show an error
-            ' and stop.
-            Return False
-        End Try
-    End Function
 
     ''' <summary>
     ''' copies template and creates program file
@@ -556,10 +425,10 @@ Public Class frmMain
 
     ''' <summary>
     ''' Apply and Write File
-    ''' Compile program file
+    ''' Compile program file in the main window, which shows the messages and the progress
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub CompileConfig()
+    Friend Sub PrepareCompilation()
         Try
             newLogEvent(LogTypes.INFO, "Start compilation of configuration...", "")
             Dim success As Boolean = False
@@ -574,23 +443,19 @@ Public Class frmMain
                 txbConfigType.Text = Definition.LibraryKey
                 txbConfigLib.Text = Definition.LibraryName
                 ' Order matters: grid values go into Definition, Definition is written to file,
-                ' and only then is the compiler dialog opened.
+                ' and only then is the compilation started.
                 If applyConfig(Definition) Then
                     If Definition.writeConfigFile Then
-                        ' Re-armed so the Activated event raised when the compiler dialog closes
-                        ' does not forward that click to a strip item.
-                        first_run = True
-                        fCompile = New frmCompiler(Definition, Me.PG5Vers)
-                        fCompile.ShowDialog()
-                        If fCompile.DialogResult = Windows.Forms.DialogResult.OK Then
+                        Dim mainForm As frmMainMDIContainer = CType(Me.ParentForm, frmMainMDIContainer)
+                        If mainForm.compileConfig(Definition) = ResultCodes.OK Then
                             success = True
                         End If
                     Else
-                        newLogEvent(LogTypes.EROR, "CompileConfig error: Failed to write configuration to file", "")
+                        newLogEvent(LogTypes.EROR, "PrepareCompilation error: Failed to write configuration to file", "")
                         MessageBox.Show("Failed to write configuration to file", sDisplayName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End If
                 Else
-                    newLogEvent(LogTypes.EROR, "CompileConfig error: Failed to apply values", "")
+                    newLogEvent(LogTypes.EROR, "PrepareCompilation error: Failed to apply values", "")
                 End If
                 If success Then
                     newLogEvent(LogTypes.INFO, "Succesfully finished compilation of configuration", "")
@@ -602,11 +467,11 @@ Public Class frmMain
             End If
 
         Catch ex As Exception
-            newLogEvent(LogTypes.EROR, "CompileConfig error: " & ex.Message, "")
+            newLogEvent(LogTypes.EROR, "PrepareCompilation error: " & ex.Message, "")
         End Try
     End Sub
 
-    Private Sub openConfigurationFile()
+    Friend Sub openConfigurationFile()
         Try
             ' Needs a loaded Definition; without one the exception is only logged.
             Dim fname As String = Path.Combine(Definition.ConfigurationFileDir, Definition.ConfigurationFile)
@@ -641,7 +506,7 @@ Public Class frmMain
             newLogEvent(LogTypes.EROR, "showAppHelp error: " & ex.Message, "")
         End Try
     End Sub
-    Private Sub showLibHelp()
+    Friend Sub showLibHelp()
         Try
             If Not IsNothing(Definition) Then
                 ' The definition file must be found before its folder and help file name can be
@@ -668,7 +533,7 @@ Public Class frmMain
 
     Private Sub tsbCompile_Click(sender As Object, e As EventArgs) Handles tsbCompile.Click
         Try
-            CompileConfig()
+            PrepareCompilation()
         Catch ex As Exception
             newLogEvent(LogTypes.EROR, "tsbCompile_Click error: " & ex.Message, "")
         End Try
@@ -721,8 +586,12 @@ Public Class frmMain
     End Sub
 
     Private Sub BrowseForNewConfigurationToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles BrowseForNewConfiurationToolStripMenuItem.Click
+        BrowseConfigFile()
+    End Sub
+
+    Friend Sub BrowseConfigFile()
         Try
-            Dim fbrowse As New frmSelectConfigurationFile()
+            Dim fbrowse As New frmSelectConfigurationFile(Definition)
             fbrowse.ShowDialog()
             If fbrowse.DialogResult = Windows.Forms.DialogResult.OK Then
                 Dim einf As String = ""
@@ -769,7 +638,7 @@ Public Class frmMain
 
     Private Sub CompileToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CompileToolStripMenuItem.Click
         Try
-            CompileConfig()
+            PrepareCompilation()
         Catch ex As Exception
             newLogEvent(LogTypes.EROR, "CompileToolStripMenuItem_Click error: " & ex.Message, "")
         End Try
@@ -812,6 +681,10 @@ Public Class frmMain
 #End Region
 
     Private Sub frmMain_Closing(sender As Object, e As ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        ApplyModifOnClose()
+    End Sub
+
+    Friend Sub ApplyModifOnClose()
 
         Try
             ' The grid selection is written back on every close. Failures are only logged and
@@ -827,7 +700,7 @@ Public Class frmMain
             End If
 
         Catch ex As Exception
-            newLogEvent(LogTypes.EROR, "frmMain_Closing error: " & ex.Message, "")
+            newLogEvent(LogTypes.EROR, "ApplyModifOnClose error: " & ex.Message, "")
         End Try
 
 
@@ -845,7 +718,7 @@ Public Class frmMain
                 ' Function keys bypass the disabled button and menu item, so _ConfigOK is checked
                 ' again here.
                 If _ConfigOK Then
-                    CompileConfig()
+                    PrepareCompilation()
                 Else
                     MessageBox.Show("Cannot compile because configuration was not read successfully", sDisplayName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
@@ -861,17 +734,12 @@ Public Class frmMain
 
 #End Region
 
-    Private Sub frmMain_Activated(sender As Object, e As EventArgs) Handles MyBase.Activated
+    ''' <summary>
+    ''' Called by the main window when it is activated again, with the cursor's screen position.
+    ''' </summary>
+    Friend Sub onActivation(ByVal mPos As System.Drawing.Point)
         ' forward the click that activated the form to the strip item under the cursor
-        Dim mPos As System.Drawing.Point
         Dim r As Rectangle
-        ' The first activation after startup or after the compiler dialog is ignored; see
-        ' first_run.
-        If first_run Then
-            first_run = False
-            Exit Sub
-        End If
-        mPos = Cursor.Position
         If ToolStrip1.Visible Then
             For Each ti As ToolStripItem In ToolStrip1.Items
                 r = ti.Bounds
