@@ -76,7 +76,7 @@ Public Class ClassCompiler
                 reportToGUI("-", "Error: Searching NGCC file failed")
 
                 Call ReportResult()
-                Return ResultCode
+                Return ResultCodes.NGCCNotPresent
             End If
         Catch ex As Exception
             newLogEvent(LogTypes.EROR, "frmCompiler_Load error: " & ex.Message)

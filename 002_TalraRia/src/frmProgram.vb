@@ -241,7 +241,8 @@ Public Class frmProgram
             dgvCLS.Rows.Clear()
             ' Six cells in the grid's column order: code, hidden code sort key, enabled, hidden
             ' enabled sort key, CLN, description.
-            Dim row(5) As String
+            ' Object cells, so the Enabled cell holds the Boolean that the checkbox column shows.
+            Dim row(5) As Object
             For Each x As ClassCLS In Def.CLSList.Values
                 row(0) = x.CLC
                 ' The two-digit key keeps text sorting in numeric order, e.g. 7 becomes "07" and
@@ -251,10 +252,10 @@ Public Class frmProgram
                     row(2) = True
                     ' The hidden sort cell mirrors the checkbox as "1" or "0" so the Enabled
                     ' column can be sorted.
-                    row(3) = 1
+                    row(3) = "1"
                 Else
                     row(2) = False
-                    row(3) = 0
+                    row(3) = "0"
                 End If
                 row(4) = x.CLN
                 row(5) = x.Description
