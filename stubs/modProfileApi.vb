@@ -52,11 +52,7 @@ Friend Module modProfileApi
     Friend Function WritePrivateProfileString(ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lplFilename As String) As Integer
         Try
             Dim lines As List(Of String) = readLines(lplFilename)
-            Dim iSection As Integer = findSection(lines, lpAppName)
-            If iSection < 0 Then
-                lines.Add("[" & lpAppName & "]")
-                iSection = lines.Count - 1
-            End If
+            Dim iSection As Integer = addSection(lines, lpAppName)
             Dim sLine As String = lpKeyName & "=" & lpString
             Dim iKey As Integer = findKey(lines, iSection, lpKeyName)
             If iKey >= 0 Then
@@ -77,11 +73,7 @@ Friend Module modProfileApi
     Friend Function WritePrivateProfileSection(ByVal lpAppName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
         Try
             Dim lines As List(Of String) = readLines(lpFileName)
-            Dim iSection As Integer = findSection(lines, lpAppName)
-            If iSection < 0 Then
-                lines.Add("[" & lpAppName & "]")
-                iSection = lines.Count - 1
-            End If
+            Dim iSection As Integer = addSection(lines, lpAppName)
             For i As Integer = sectionEnd(lines, iSection) - 1 To iSection + 1 Step -1
                 If isEntry(lines(i)) Then lines.RemoveAt(i)
             Next
@@ -120,6 +112,12 @@ Friend Module modProfileApi
             If s.StartsWith("[") AndAlso s.IndexOf("]"c) > 0 AndAlso String.Compare(s.Substring(1, s.IndexOf("]"c) - 1).Trim, sSection, True) = 0 Then Return i
         Next
         Return -1
+    End Function
+
+    ''' <summary>Index of the section's header, appended at the end when the section is missing.</summary>
+    Private Function addSection(ByVal lines As List(Of String), ByVal sSection As String) As Integer
+        If findSection(lines, sSection) < 0 Then lines.Add("[" & sSection & "]")
+        Return findSection(lines, sSection)
     End Function
 
     ''' <summary>Index of the next section header after iSection, or the line count.</summary>
