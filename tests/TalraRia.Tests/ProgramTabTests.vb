@@ -43,7 +43,7 @@ Public Class ProgramTabTests
             CallPrivate(prog, "dgSortColumns", prog.dgvCLS, click)
             Assert.Equal({"A", "B", "C"}, Enumerable.Range(0, 3).Select(Function(i) CStr(prog.dgvCLS.Rows(i).Cells("CLS_CLCode").Value)).OrderBy(Function(c) c))
 
-            prog.ApplyModifOnClose()
+            main.Close()
         End Using
         Dim def As New ClassDefinition(sNgcf)
         Assert.True(def.readProgramFile())
