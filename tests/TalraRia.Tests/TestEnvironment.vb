@@ -130,7 +130,8 @@ Friend Module TestEnvironment
     Friend Function WaitForLog(ByVal sLog As String, ByVal sText As String, ByVal iFromLength As Integer) As Boolean
         Dim sw As Stopwatch = Stopwatch.StartNew
         While sw.ElapsedMilliseconds < 60000
-            If File.Exists(sLog) AndAlso File.ReadAllText(sLog).Length > iFromLength AndAlso File.ReadAllText(sLog).Substring(iFromLength).Contains(sText) Then Return True
+            Dim sNow As String = If(File.Exists(sLog), File.ReadAllText(sLog), "")
+            If sNow.Length > iFromLength AndAlso sNow.Substring(iFromLength).Contains(sText) Then Return True
             Threading.Thread.Sleep(250)
         End While
         Return False
