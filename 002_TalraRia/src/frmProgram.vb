@@ -276,6 +276,7 @@ Public Class frmProgram
         Try
             ' Rows are matched to CLSList by CLC code, so grid order does not matter. Rows with
             ' unknown codes are skipped, and entries without a row keep their values.
+            dgvCLS.EndEdit()
             For Each dr As DataGridViewRow In dgvCLS.Rows
                 Dim dict As Dictionary(Of String, ClassCLS) = Def.CLSList
                 Dim key As String = CStr(dr.Cells("CLS_CLCode").Value)

@@ -42,6 +42,12 @@ Public Class ProgramTabTests
             Assert.Equal(False, prog.dgvCLS.Rows(0).Cells("CLS_Enabled").Value)
             CallPrivate(prog, "dgSortColumns", prog.dgvCLS, click)
             Assert.Equal({"A", "B", "C"}, Enumerable.Range(0, 3).Select(Function(i) CStr(prog.dgvCLS.Rows(i).Cells("CLS_CLCode").Value)).OrderBy(Function(c) c))
+            ' a checkbox click still in edit when the window closes
+            prog.dgvCLS.CurrentCell = prog.dgvCLS.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("CLS_CLCode").Value) = "D").Cells("CLS_Enabled")
+            prog.dgvCLS.BeginEdit(False)
+            Dim editing As IDataGridViewEditingCell = prog.dgvCLS.CurrentCell
+            editing.EditingCellFormattedValue = True
+            editing.EditingCellValueChanged = True
 
             main.Close()
         End Using
@@ -51,6 +57,7 @@ Public Class ProgramTabTests
         Assert.Equal("3,7..9", def.CLSList("C").CLN)
         Assert.Equal("Reserve", def.CLSList("C").Description)
         Assert.True(def.CLSList("A").Enabled)
+        Assert.True(def.CLSList("D").Enabled)
     End Sub
 
     <Fact>
