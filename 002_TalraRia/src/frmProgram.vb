@@ -274,9 +274,9 @@ Public Class frmProgram
     ''' </summary>
     Private Function applyConfig(ByRef Def As ClassDefinition) As Boolean
         Try
+            dgvCLS.EndEdit()
             ' Rows are matched to CLSList by CLC code, so grid order does not matter. Rows with
             ' unknown codes are skipped, and entries without a row keep their values.
-            dgvCLS.EndEdit()
             For Each dr As DataGridViewRow In dgvCLS.Rows
                 Dim dict As Dictionary(Of String, ClassCLS) = Def.CLSList
                 Dim key As String = CStr(dr.Cells("CLS_CLCode").Value)
