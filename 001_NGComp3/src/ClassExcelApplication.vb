@@ -10,7 +10,7 @@ Public Class ClassExcelApplication
         If System.IO.File.Exists(sFileName) Then
             _FileName = sFileName
         Else
-            Throw New ArgumentException("ClassExcelApplication New error: The passed file '" & FileName & "' does not exist")
+            Throw New ArgumentException("ClassExcelApplication New error: The passed file '" & sFileName & "' does not exist")
         End If
     End Sub
     Friend Shared Function testExcelApplication() As Integer

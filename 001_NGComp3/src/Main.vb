@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Exit codes: -1 setup, -8 no spreadsheet access, -2 stand-alone, -3 to -5 program file, -6
-''' configuration, -7 library info; otherwise the compiler's result.
+''' configuration, -7 library info, -101 an unexpected error; otherwise the compiler's result.
 ''' </summary>
 Module Main
     Dim _PG5AddOn As Boolean
@@ -146,7 +146,8 @@ Module Main
             ' either setup or the compiler.
             Environment.Exit(iRes)
         Catch ex As Exception
-
+            newLogEvent(LogTypes.EROR, "RunApplication error: " & ex.Message)
+            Environment.Exit(ResultCodes.CatchErrorLoad)
         End Try
     End Sub
 

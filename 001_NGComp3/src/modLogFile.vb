@@ -124,6 +124,11 @@ Module modLogFile
 
             LogStreamWriter.Close()
         Catch ex As Exception
+            ' The writer is closed so the log file is not left open.
+            Try
+                If Not IsNothing(LogStreamWriter) Then LogStreamWriter.Close()
+            Catch
+            End Try
         Finally
             Try
                 ' Release throws SemaphoreFullException if the count is already at its maximum of
@@ -199,7 +204,7 @@ Module modLogFile
             ' The API returns nonzero on success and zero on failure.
             WriteIniFile = WritePrivateProfileString(strSection, strKey, strValue, strIniFile)
         Catch ex As Exception
-            WriteIniFile = 1 ' Error;
+            WriteIniFile = 0 ' Error;
         End Try
 
     End Function
@@ -208,7 +213,7 @@ Module modLogFile
         Try
             WriteIniSection = WritePrivateProfileSection(strSection, strValue, strIniFile)
         Catch ex As Exception
-            WriteIniSection = 1 ' Error;
+            WriteIniSection = 0 ' Error;
         End Try
 
     End Function
