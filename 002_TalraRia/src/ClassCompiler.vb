@@ -64,6 +64,9 @@ Public Class ClassCompiler
                     newLogEvent(LogTypes.SYST, "Compilation finished after " & TimeDiff.TotalSeconds & " s")
                 Else
                     newLogEvent(LogTypes.EROR, "Compilation failed")
+                    ' A failure that no sheet recorded (data file, output file) still counts as
+                    ' an error.
+                    If _FatalErrors.Count = 0 Then _FatalErrors.Add("Compilation failed")
                     If IO.File.Exists(IO.Path.Combine(_Definition.ProgramFileDir, _Definition.OutputFile)) Then
                         IO.File.Delete(IO.Path.Combine(_Definition.ProgramFileDir, _Definition.OutputFile))
                     End If
@@ -471,6 +474,8 @@ NextCol:
             If getVerticalMacroCalls(sheet, ds, bUseCLN, CLFList) Then
                 ' Write the info "treated" in CLF
                 _DataFile.WriteCLF(sheet.TableName, CLFList, sheet.LastParsedRow)
+            Else
+                Return False
             End If
 
             Return True
@@ -695,7 +700,7 @@ NextRow:
             Call reportToGUI(sheet.TableName, "Start reading " & sColumn & "s from Configuration file")
 
             'Check if the required sheet is present
-            If _DataFile.Sheets.Contains(sheet.TableName & "$") Then
+            If _DataFile.Sheets.Contains(sheet.TableName & "$", StringComparer.OrdinalIgnoreCase) Then
                 sheet.Present = True
             Else
                 If sheet.Required > 0 Then
@@ -994,6 +999,8 @@ NextRow:
         Catch ex As Exception
             newLogEvent(LogTypes.EROR, "writeOutputfile error: " & ex.Message)
             Return False
+        Finally
+            If Not IsNothing(FS) Then FS.Close()
         End Try
     End Function
 

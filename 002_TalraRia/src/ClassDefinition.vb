@@ -147,11 +147,9 @@ Public Class ClassDefinition
             Dim sProgramFileDir As String = Path.GetDirectoryName(ProgramFile)
             Dim ext As String = Path.GetExtension(sFile)
             If String.Compare(ext, ".xls", True) = 0 Or String.Compare(ext, ".xlsx", True) = 0 Then
-                ' Only .xls and .xlsx paths update the fields. For any other extension the fields
-                ' keep their earlier values, and only those are checked for existence. Only a path
-                ' starting with ".." is resolved against the program folder. Other relative paths
-                ' such as "Data\lib.xlsx" fall to the last branch, which keeps only the file name
-                ' for the lookup.
+                ' Only .xls and .xlsx paths update the fields; any other extension gives False. A
+                ' path starting with ".." is resolved against the program folder, and so are other
+                ' relative paths such as "Data\lib.xlsx" in the last branch.
                 If Path.IsPathRooted(sFile) Then
                     'rooted i.e. absolute, so directory is defined and file name
                     newLogEvent(LogTypes.INFO, "Configuration file is rooted (" & sFile & ")", "")
@@ -170,12 +168,14 @@ Public Class ClassDefinition
                     ' to the program file.
                     _ConfigurationFileDefinition = sFile
                 Else
-                    'in the same directory as program file
-                    newLogEvent(LogTypes.INFO, "Configuration file (" & sFile & ") is in same directory as program file", "")
+                    'in the directory of the program file or below it
+                    newLogEvent(LogTypes.INFO, "Configuration file (" & sFile & ") is relative to the directory of the program file", "")
                     _ConfigurationFile = Path.GetFileName(sFile)
-                    _ConfigurationFileDir = sProgramFileDir
+                    _ConfigurationFileDir = Path.GetDirectoryName(Path.Combine(sProgramFileDir, sFile))
                     _ConfigurationFileDefinition = sFile
                 End If
+            Else
+                Return False
             End If
             Dim sPath_conf As String = Path.Combine(_ConfigurationFileDir, _ConfigurationFile)
             If File.Exists(sPath_conf) Then
@@ -394,7 +394,7 @@ Public Class ClassDefinition
 
     ''' <summary>search ngcc files for all relevant libraries and parse all definitions into ClassNGC_Definition</summary>
     Friend Shared Function SeachNGCCFiles(ByRef PG5Vers As PG5Version) As List(Of ClassNGC_Definition)
-        ' Any exception, including a missing App folder, returns an empty list and logs nothing.
+        ' Any exception, including a missing App folder, is logged and returns an empty list.
         Try
             Dim List As New List(Of ClassNGC_Definition)
             If PG5Vers.LibsDir.Length > 0 Then
@@ -417,6 +417,7 @@ Public Class ClassDefinition
             End If
             Return List
         Catch ex As Exception
+            newLogEvent(LogTypes.EROR, "SeachNGCCFiles error: " & ex.Message, "")
             Return New List(Of ClassNGC_Definition)
         End Try
     End Function

@@ -95,6 +95,7 @@ Class ClassNGConfigSourceSheet
         Required = 0
         Present = False
         MacroCalls = New List(Of String)
+        MacroCallParam = ""
         Errors = New List(Of String)
         Warnings = New List(Of String)
         ' The += on iLTx needs the key to exist already, so these four lists are pre-filled for
@@ -342,11 +343,11 @@ Class ClassNGConfigSourceSheet
                             fTxt(iIndex) = Data.TLen
                             sTxt(iIndex) = sVal
                             If Len(sVal) > 0 Then
-                                ' Reads the symbol at iIndex + 1 and appends the current count, so
-                                ' each entry gets its own name. For example, symbol "MSG" with 3
-                                ' texts already recorded gives "MSG3". An empty cell emits an
-                                ' empty parameter.
-                                Dim ct As New call_text(TextSymbol(iIndex + 1) & CallText.Count, sVal)
+                                ' Reads the symbol that the Txt_s row stored under the same index
+                                ' and appends the current count, so each entry gets its own name.
+                                ' For example, symbol "MSG" with 3 texts already recorded gives
+                                ' "MSG3". An empty cell emits an empty parameter.
+                                Dim ct As New call_text(TextSymbol(iIndex) & CallText.Count, sVal)
                                 ct.Index = iIndex
                                 CallText.Add(CallText.Count, ct)
                                 sReturned = "," & ct.TextSymb

@@ -86,7 +86,7 @@ Public Class PG5Version
                             If Me.findGlobalIni(Path.Combine(sAppPath, "SBC" & "\" & "PG5" & " " & "V2." & iMinor & "." & iBuild_Refined & "xx")) Then
                                 Return True
                                 'Some PG5 2.2.xx don't have the 'V' char
-                            ElseIf Me.findGlobalIni(Path.Combine(sAppPath, "SBC" & "\" & "PG5" & " " & "$2." & iMinor & "." & iBuild_Refined & "xx")) Then
+                            ElseIf Me.findGlobalIni(Path.Combine(sAppPath, "SBC" & "\" & "PG5" & " " & "2." & iMinor & "." & iBuild_Refined & "xx")) Then
                                 Return True
                             End If
 
@@ -98,7 +98,7 @@ Public Class PG5Version
                             If Me.findGlobalIni(Path.Combine(sUserPath, "SBC" & "\" & "PG5" & " " & "V2." & iMinor & "." & iBuild_Refined & "xx")) Then
                                 Return True
                                 'Some PG5 2.3.xx don't have the 'V' char
-                            ElseIf Me.findGlobalIni(Path.Combine(sUserPath, "SBC" & "\" & "PG5" & " " & "$2." & iMinor & "." & iBuild_Refined & "xx")) Then
+                            ElseIf Me.findGlobalIni(Path.Combine(sUserPath, "SBC" & "\" & "PG5" & " " & "2." & iMinor & "." & iBuild_Refined & "xx")) Then
                                 Return True
                             End If
 

@@ -103,8 +103,10 @@ Public Class ClassExcelAutomation
             Catch ex As Exception
                 newLogEvent(LogTypes.EROR, "ExcelAuto.New error (file is not open): " & ex.Message, "")
                 Try
+                    ' Excel is quit only when no workbook is open in it, as in CloseFile; a running
+                    ' instance with the user's workbooks is shown again instead.
                     If Not IsNothing(m_xlApp) Then
-                        m_xlApp.Quit()
+                        If m_xlApp.Workbooks.Count = 0 Then m_xlApp.Quit() Else m_xlApp.Visible = True
                     End If
                 Catch
                 End Try
@@ -184,9 +186,8 @@ Public Class ClassExcelAutomation
         Try
             If Not Me.Ready() Then Return False
             For Each wsSheet In m_Workbook.Sheets
-                ' This match is case-sensitive, unlike the header comparisons elsewhere in this
-                ' class.
-                If String.Compare(wsSheet.Name, SheetName) = 0 Then
+                ' Case is ignored, as Excel does for sheet names.
+                If String.Compare(wsSheet.Name, SheetName, True) = 0 Then
                     m_Worksheet = wsSheet
                     m_Worksheet.Activate()
                     m_Range = m_Worksheet.Range("A1", "A1")
@@ -464,7 +465,9 @@ Public Class ClassExcelAutomation
                     sAddr1 = GetCellAddressA1(2, iParamCol)
                     sAddr2 = GetCellAddressA1(iLastLine + 1, iParamCol)
                     m_Range = m_Worksheet.Range(sAddr1, sAddr2)
-                    Dim arrValue As Object(,) = m_Range.Value
+                    ' A one-cell range gives a single value, not an array.
+                    Dim oValue As Object = m_Range.Value
+                    Dim arrValue As Object(,) = If(TypeOf oValue Is Object(,), oValue, Array.CreateInstance(GetType(Object), {1, 1}, {1, 1}))
                     For row = 1 To arrValue.Length
                         arrValue(row, 1) = ""
                     Next
@@ -503,7 +506,9 @@ Public Class ClassExcelAutomation
                     sAddr1 = GetCellAddressA1(2, iParamCol)
                     sAddr2 = GetCellAddressA1(iLastLine + 1, iParamCol)
                     m_Range = m_Worksheet.Range(sAddr1, sAddr2)
-                    Dim arrValue As Object(,) = m_Range.Value
+                    ' A one-cell range gives a single value, not an array.
+                    Dim oValue As Object = m_Range.Value
+                    Dim arrValue As Object(,) = If(TypeOf oValue Is Object(,), oValue, Array.CreateInstance(GetType(Object), {1, 1}, {1, 1}))
                     ' Keys are sheet row numbers, stored at array index row - 1; keys outside 2 to
                     ' iLastLine + 1 are ignored. With iLastLine 3 and keys 2 and 3, row 4 receives
                     ' "End".

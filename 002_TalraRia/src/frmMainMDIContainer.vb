@@ -262,7 +262,7 @@ Public Class frmMainMDIContainer
 
             End If
         Catch ex As Exception
-
+            newLogEvent(LogTypes.EROR, "frmMDIContainer_Load error: " & ex.Message, "")
         End Try
     End Sub
     ''' <summary>
@@ -342,12 +342,13 @@ Public Class frmMainMDIContainer
             Dim sCrypt As String = ""
             Dim iVers As Integer = 0
             Dim blCrypt As Boolean = False
-            ' Order matters here. Once -cpt has been seen, the first branch takes every later
-            ' argument, whatever its extension, and the last one wins.
+            ' Order matters here. Once -cpt has been seen, the first branch takes the next
+            ' argument, whatever its extension, as the file to encrypt.
             For Each sPara In My.Application.CommandLineArgs
                 If blCrypt = True Then
                     ' This is the second input parameter -> the file to be encoded
                     _CryptThisFile = sPara
+                    blCrypt = False
                 ElseIf sPara.EndsWith(".ngcf", StringComparison.OrdinalIgnoreCase) Then
                     ' This is the previous parameter. It defines which program file to be opened ("-prg" is not required)
                     sPassedFile = sPara
@@ -406,8 +407,8 @@ Public Class frmMainMDIContainer
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub CreateNewProgram(ByRef definition As ClassNGC_Definition)
+        Dim writer As System.IO.StreamWriter = Nothing
         Try
-            Dim writer As System.IO.StreamWriter
             Dim sTargetDataFileName As String
             Dim sSourceDataFile As String = ""
             Dim sDataFileExt As String = "xls"
@@ -484,6 +485,7 @@ Public Class frmMainMDIContainer
             newLogEvent(LogTypes.INFO, "Finished creation of new program", "")
         Catch ex As Exception
             newLogEvent(LogTypes.EROR, "CreateNewProgram error:  " & ex.Message, "")
+            If Not IsNothing(writer) Then writer.Close()
         End Try
     End Sub
     ''' <summary>
@@ -960,13 +962,13 @@ Public Class frmMainMDIContainer
     Private Sub frmMainMDIContainer_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         Try
             For Each tabPage As TabPage In TabCtrlPrograms.TabPages
-                ' Every tab is expected to hold a frmProgram. An exception from any tab ends the
-                ' loop, and the close still proceeds.
-                Dim prog As frmProgram = tabPage.Controls.OfType(Of frmProgram).First
-                prog.ApplyModifOnClose()
+                ' A tab without a frmProgram (its creation failed) is skipped, so the later tabs
+                ' still write their changes; ApplyModifOnClose logs its own errors.
+                Dim prog As frmProgram = tabPage.Controls.OfType(Of frmProgram).FirstOrDefault
+                If IsNothing(prog) = False Then prog.ApplyModifOnClose()
             Next
         Catch ex As Exception
-            ' Do nothing
+            newLogEvent(LogTypes.EROR, "frmMainMDIContainer_Closing error: " & ex.Message, "")
         End Try
     End Sub
 #End Region 'Form events handling

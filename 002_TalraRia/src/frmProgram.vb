@@ -583,7 +583,7 @@ Public Class frmProgram
                 MessageBox.Show("The output file '" & fname & "' does not exist" & vbNewLine & vbNewLine & "Please first compile the configuration", sDisplayName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         Catch ex As Exception
-
+            newLogEvent(LogTypes.EROR, "OpenOutputfile error:" & ex.Message, "")
         End Try
     End Sub
 

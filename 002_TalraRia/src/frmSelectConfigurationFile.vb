@@ -57,11 +57,11 @@ Public Class frmSelectConfigurationFile
             With Me.OpenConfigFileDialog
                 Me.OpenConfigFileDialog.Title = "Browse for new Configuration file"
                 .InitialDirectory = sInitialDir
+                .FileName = ""
                 .FileName = IO.Path.GetFileName(_Def.ConfigurationFile)
                 .Filter = "Configuration file|*.xls;*.xlsx|All files (*.*)|*.*"
                 ' Restores the process's current directory after browsing.
                 .RestoreDirectory = True
-                .FileName = ""
                 If .ShowDialog() = DialogResult.OK Then
                     ' Only the text box changes here; nothing is applied until Select.
                     Me.txbConfigurationFile.Text = getConfigFileName(.FileName)
@@ -128,7 +128,7 @@ Public Class frmSelectConfigurationFile
                                            sDisplayName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         Catch ex As Exception
-
+            Call newLogEvent(LogTypes.EROR, "frmSelectConfigurationFile btnSelect_Click error: " & ex.Message, "")
         End Try
     End Sub
 

@@ -73,6 +73,12 @@ Public Class CompileRuleTests
         Assert.Equal(",4276803,1,123,45", Formatted("TechTalk", "ABC0112345"))
         Assert.Equal(",plain", Formatted("", "plain"))
         Assert.Equal(",", Formatted("", "__EMPTY__"))
+        ' a text parameter takes its symbol from the Txt_s row before it
+        Dim texts As New ClassNGConfigSourceSheet("S")
+        texts.AddMacroParameter(New DATA_ROW With {.Name = "S", .Form = "Txt_s", .Used = True}, 2, True, "MSG", False)
+        Assert.Equal(",MSG0", Formatted("Txt_pi", "Hello", texts))
+        Assert.Equal("Hello", texts.CallText(0).Text)
+        Assert.Empty(texts.Errors)
     End Sub
 
     <Fact>

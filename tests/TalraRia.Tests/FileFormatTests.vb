@@ -113,6 +113,14 @@ Public Class FileFormatTests
         Assert.True(pg5.ScanProjectLibraries(sNgcf))
         Assert.False(pg5.UseLibrariesList)
         Assert.True(New ClassDefinition(sNgcf) With {.LibraryKey = "BLXDEMO"}.SearchNGCCFile(pg5))
+
+        ' an installation folder whose name lacks the 'V' is found too
+        Dim sNoV As String = Path.Combine(HomeOf(sNgcf), "SBC", "PG5 2.3.1xx")
+        Directory.Move(sPG5, sNoV)
+        Dim sIni As String = Path.Combine(sNoV, "V2.3.100", "PG5Global.ini")
+        File.WriteAllText(sIni, File.ReadAllText(sIni).Replace(sPG5, sNoV))
+        WriteSharedSettings(1)
+        Assert.Equal(0, RunNGComp3(HomeOf(sNgcf), "PG5=23100", sNgcf))
     End Sub
 
 End Class

@@ -69,6 +69,13 @@ Public Class NGComp3Tests
         End Using
         Assert.Equal(-102, RunNGComp3(sHome, "PG5=23100", sNgcf))
         Assert.False(File.Exists(Path.ChangeExtension(sNgcf, ".ngcs")))
+        ' so does a compiled file that cannot be written
+        Using wb As New XLWorkbook(sXlsx)
+            wb.Worksheet("Points").Cell(7, 1).Value = "*End*"
+            wb.Save()
+        End Using
+        Directory.CreateDirectory(Path.ChangeExtension(sNgcf, ".ngcs"))
+        Assert.Equal(-102, RunNGComp3(sHome, "PG5=23100", sNgcf))
     End Sub
 
 End Class

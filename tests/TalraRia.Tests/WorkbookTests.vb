@@ -28,6 +28,7 @@ Public Class WorkbookTests
             Assert.Equal({"CLC", "CLN", "CLF", "Name"}, vertical.Rows(0).ItemArray.Take(4).Select(Function(o) CStr(o)))
             Assert.Equal("12.5", vertical.Rows(1)("F5"))
             Assert.Equal("*End*", vertical.Rows(6)("F1"))
+            Assert.Equal(7, excel.getTable("POINTS", True).Tables(0).Rows.Count)
 
             Dim horizontal As DataTable = excel.getTable("Columns", False).Tables(0)
             Assert.Equal({"L1", "L2", "L3"}, horizontal.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
