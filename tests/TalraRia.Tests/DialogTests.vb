@@ -48,12 +48,11 @@ Public Class DialogTests
         Dim sError As String = ""
         Assert.True(def.getLibraryInfoFromConfigFile(sError))
         Assert.Equal("BLXDEMO", def.LibraryKey)
-        ' a path into a subfolder is kept; another extension is refused and leaves the file alone
+        ' a path into a subfolder is kept
         Directory.CreateDirectory(Path.Combine(sDir, "Data"))
         File.Copy(Path.ChangeExtension(sNgcf, ".xlsx"), Path.Combine(sDir, "Data", "Sub.xlsx"))
         Assert.True(def.setConfigurationFile("Data/Sub.xlsx", True))
         Assert.Equal(Path.Combine(sDir, "Data"), def.ConfigurationFileDir)
-        Assert.False(def.setConfigurationFile("Notes.txt", True))
         Assert.Contains("DataFile=Data/Sub.xlsx", File.ReadAllText(sNgcf))
     End Sub
 

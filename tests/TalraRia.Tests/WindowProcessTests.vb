@@ -29,7 +29,7 @@ Public Class WindowProcessTests
         File.Copy(Path.Combine(HomeOf(sNgcf), "SBC", "PG5 V2.3.1xx", "Libs", "App", "BLXDEMO.ngcd"), sNgcd, True)
         WriteSharedSettings(1)
         Dim iLog As Integer = LogLength()
-        Dim p As Process = StartWindow(HomeOf(sNgcf), "-cpt", sNgcd, "PG5=23100")
+        Dim p As Process = StartWindow(HomeOf(sNgcf), "-cpt", sNgcd)
         Try
             Assert.True(WaitForLog(m_Log, "File encryption finished OK", iLog))
         Finally
