@@ -84,8 +84,6 @@ Public Class ClassBINI
             Dim sRecord As String
 
             Dim sSectionName As String
-            Dim sSectionCurrent As String = ""
-
             Dim sKeyCurrent As String = ""
             Dim sKey As String
             Dim sValue As String
@@ -137,7 +135,7 @@ Public Class ClassBINI
                                 oClassCurrent = m_Sections(sSectionName)
                                 ' Clears the last key, so continuation lines right after a header
                                 ' are dropped.
-                                sSectionCurrent = ""
+                                sKeyCurrent = ""
                             End If
 
                         End If
@@ -161,7 +159,7 @@ Public Class ClassBINI
                             If oClassCurrent.AddKey(sKey, sValue) Then
                                 ' Remembers the key so that following lines without "=" can be
                                 ' appended to it.
-                                sSectionCurrent = sKey
+                                sKeyCurrent = sKey
                             End If
 
                         End If
@@ -169,8 +167,8 @@ Public Class ClassBINI
                     Else
 
                         If sRecord.Length > 0 Then
-                            If Not IsNothing(oClassCurrent) And sSectionCurrent.Length > 0 Then
-                                oClassCurrent.AddKeyValue(sSectionCurrent, sRecord)
+                            If Not IsNothing(oClassCurrent) And sKeyCurrent.Length > 0 Then
+                                oClassCurrent.AddKeyValue(sKeyCurrent, sRecord)
                             End If
                         Else
                             'Empty line here...

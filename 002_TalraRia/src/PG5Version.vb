@@ -426,8 +426,8 @@ Public Class PG5Version
                             sPath = sLibFile
                         End If
 
-                        Dim oCPU As New PG5Library(sKey, sPath, sLibVers, sLibName)
-                        Me.Libraries.Add(oCPU.LibID, oCPU)
+                        Dim oLibrary As New PG5Library(sKey, sPath, sLibVers, sLibName)
+                        Me.Libraries.Add(oLibrary.LibID, oLibrary)
                     End If
                 End If
             End If

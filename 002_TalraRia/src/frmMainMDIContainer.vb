@@ -925,7 +925,7 @@ Public Class frmMainMDIContainer
                 openConfigFile()
             End If
         Catch ex As Exception
-            newLogEvent(LogTypes.EROR, "frmMain_KeyDown error: " & ex.Message, "")
+            newLogEvent(LogTypes.EROR, "frmMainMDIContainer_KeyDown error: " & ex.Message, "")
         End Try
     End Sub
 

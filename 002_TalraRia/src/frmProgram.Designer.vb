@@ -445,7 +445,7 @@ Partial Class frmProgram
         Me.CLS_Description.Name = "CLS_Description"
         Me.CLS_Description.ToolTipText = "Description of the Compilation Line Selection"
         '
-        'frmMain
+        'frmProgram
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font

@@ -52,7 +52,7 @@ Public Class frmProgram
     ''' check Excel app
     ''' load configuration file
     ''' </summary>
-    Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmProgram_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             ' Makes CellValueChanged ignore the grid fill done by loadConfig. It is reset in
             ' Finally, so an error or Exit Sub cannot leave it set.
@@ -138,7 +138,7 @@ Public Class frmProgram
             ' An exception above skips this line, leaving header clicks without the custom sorting.
             AddHandler dgvCLS.ColumnHeaderMouseClick, AddressOf dgSortColumns
         Catch ex As Exception
-            newLogEvent(LogTypes.EROR, "frmMain_Load error: " & ex.Message, "")
+            newLogEvent(LogTypes.EROR, "frmProgram_Load error: " & ex.Message, "")
         Finally
             ' Finally also runs after Exit Sub, so both compile controls match _ConfigOK whenever
             ' Load ends.
@@ -682,7 +682,7 @@ Public Class frmProgram
 
 #End Region
 
-    Private Sub frmMain_Closing(sender As Object, e As ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmProgram_Closing(sender As Object, e As ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ApplyModifOnClose()
     End Sub
 
@@ -712,7 +712,7 @@ Public Class frmProgram
     ''' KeyPreview is set on the form, so these keys arrive here before the focused control sees
     ''' them.
     ''' </summary>
-    Private Sub frmMain_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmProgram_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
         Try
             If e.KeyCode = Keys.F1 Then
                 showLibHelp()
@@ -728,7 +728,7 @@ Public Class frmProgram
                 openConfigurationFile()
             End If
         Catch ex As Exception
-            newLogEvent(LogTypes.EROR, "frmMain_KeyDown error: " & ex.Message, "")
+            newLogEvent(LogTypes.EROR, "frmProgram_KeyDown error: " & ex.Message, "")
         End Try
     End Sub
 
