@@ -101,7 +101,6 @@ Module modLogFile
             ' Opened in append mode with the system ANSI code page.
             LogStreamWriter = New StreamWriter(LogFileName, True, Encoding.Default)
             Dim LogEvent As String
-            Dim Expect0x As String = ""
             If LogNewFile = True Then
                 LogStreamWriter.WriteLine("* * * * * * * * * * * * * * * * * * * *")
                 LogStreamWriter.WriteLine("* Belrarex " + sDisplayName + " version " + sDisplayVersion + " Log File")
@@ -157,8 +156,7 @@ Module modLogFile
             Else
                 ret = sDefValue
                 If sDefValue.Length Then
-                    Dim errCode As Integer
-                    errCode = WritePrivateProfileString(SectionName, KeyName, sDefValue, strIniFile)
+                    WritePrivateProfileString(SectionName, KeyName, sDefValue, strIniFile)
                 End If
             End If
 

@@ -47,7 +47,6 @@ Public Class ClassCompiler
     Friend Function Execute() As ResultCodes
         Dim CompileTime As Date = Now
         Dim TimeDiff As TimeSpan
-        Dim sFullFilePath As String
 
         Try
             _StartTime = Now
@@ -57,7 +56,6 @@ Public Class ClassCompiler
                 'Build final file
                 reportToGUI("-", "Ready to compile")
 
-                sFullFilePath = IO.Path.Combine(_Definition.ConfigurationFileDir, _Definition.ConfigurationFileDir)
                 If compileConfig() Then
                     CompileTime = Now
                     TimeDiff = CompileTime.Subtract(_StartTime)
@@ -457,7 +455,7 @@ NextCol:
 
                 ' Statuses from an earlier run are cleared first. New ones are written only if
                 ' line reading succeeds.
-                If Not _DataFile.ClearCLF(sheet.TableName, sheet.CLFExcelName, CInt(iNumLines)) Then
+                If Not _DataFile.ClearCLF(sheet.TableName, sheet.CLFExcelName, iNumLines) Then
                     sheet.Errors.Add("Failed to clear CLF column in sheet '" & sheet.TableName & "'")
                     Return False
                 End If
@@ -577,7 +575,6 @@ NextCol:
 
                     ' Scan the others columns to write the macro
                     Dim sNextCol As String
-                    Dim sColName As String
 
                     ' First scan the standard parameters
                     For Each DtRwCol As KeyValuePair(Of Integer, DATA_ROW) In sheet.DataRow
@@ -611,11 +608,8 @@ NextCol:
                             ' Each mapped variable column adds two parameters: its index, then its
                             ' value.
                             For Each DtRwCol As KeyValuePair(Of Integer, String) In VaDtRw.ExcelColNames
-                                sColName = VaDtRw.Name & " " & DtRwCol.Key
-                                Dim ColIdx = DtRwCol.Key
-                                sColName = VaDtRw.Name & " " & CStr(ColIdx)
                                 sNextCol = DatRow(DtRwCol.Value).ToString
-                                sheet.AddMacroParameter(VaDtRw, iLn, True, CStr(ColIdx), True)
+                                sheet.AddMacroParameter(VaDtRw, iLn, True, CStr(DtRwCol.Key), True)
                                 sheet.AddMacroParameter(VaDtRw, iLn, True, sNextCol, False)
                                 icp += 1
                             Next
@@ -632,7 +626,6 @@ NextCol:
                     For Each ItDtRowKvp As KeyValuePair(Of Integer, DATA_ROW) In sheet.IndexDataRow
                         ' Find alt index value in CLC to check index and act accordingly
                         Dim ItDtRow = ItDtRowKvp.Value
-                        sColName = ItDtRow.Name & " " & idx
                         ' An indexed parameter is added only when a column exists for the current
                         ' index.
                         If ItDtRow.ExcelColNames.ContainsKey(idx) = True Then

@@ -736,8 +736,7 @@ Public Class ClassDefinition
                             ' The Add below uses Count + 1 as key, so sheets stay numbered 1..n
                             ' without gaps even when a DataPoint section is skipped for lack of a
                             ' DataTableName.
-                            Dim RST As String = bini.getValue(sSection, "Required")
-                            Sheet.Required = CInt(Val(RST))
+                            Sheet.Required = CInt(Val(bini.getValue(sSection, "Required")))
 
                             'add this sheet to the list
                             ClsDef.Configuration.Sheets.Add(ClsDef.Configuration.Sheets.Count + 1, Sheet)
@@ -786,9 +785,8 @@ Public Class ClassDefinition
     ''' True and Name "Val".
     ''' </summary>
     Private Sub SearchFormat(ByRef DR As DATA_ROW)
-        Dim st As String, i As Integer, b As Integer, c As Integer, d As Integer, e As Integer
+        Dim i As Integer, b As Integer, c As Integer, d As Integer, e As Integer
         Try
-            st = DR.Name
             DR.Name = DR.Name.Trim
             ' \LC wins when both \LC and \UC appear. All marker checks ignore case.
             If InStr(1, DR.Name, "\LC", 1) <> 0 Then DR.Row_Case = RowCase.Lower Else If InStr(1, DR.Name, "\UC", 1) <> 0 Then DR.Row_Case = RowCase.Upper

@@ -147,7 +147,6 @@ Public Class ClassExcelAutomation
                 ' arrays are 1-based.
                 m_Range = m_Worksheet.Range("A1", "B10")
                 Dim arrayValue As Object(,) = m_Range.Value
-                Dim rank As Integer = arrayValue.Rank
                 For i As Integer = 1 To arrayValue.Length / 2
                     If IsNothing(arrayValue(i, 1)) Then sParam = "" Else sParam = arrayValue(i, 1).ToString
                     If IsNothing(arrayValue(i, 2)) Then sValue = "" Else sValue = arrayValue(i, 2).ToString
@@ -302,7 +301,7 @@ Public Class ClassExcelAutomation
                     m_Range = m_Worksheet.Range(sAddr1, sAddr2)
                     Dim arrTableValue As Object(,) = m_Range.Value
                     ' populate the datatable object 
-                    Dim iMaxRow As Integer = CType(arrTableValue.Length, Double) / MaxCols
+                    Dim iMaxRow As Integer = arrTableValue.Length / MaxCols
                     ' Length counts every cell, so dividing by MaxCols gives the row count; 7 rows
                     ' by 4 columns is 28 / 4 = 7.
                     For thisrow = 1 To iMaxRow
@@ -654,8 +653,7 @@ Public Class ClassExcelAutomation
             Return iVers
         Catch ex As Exception
             newLogEvent(LogTypes.EROR, "testExcelApplication: Could not find Excel Application : " & ex.Message, "")
-            ' The string converts to the Integer 0.
-            Return "0"
+            Return 0
         Finally
             ' The instance created here is always quit and released, whether or not the version
             ' was read.

@@ -57,7 +57,6 @@ Public Class frmSelectConfigurationFile
             With Me.OpenConfigFileDialog
                 Me.OpenConfigFileDialog.Title = "Browse for new Configuration file"
                 .InitialDirectory = sInitialDir
-                .FileName = ""
                 .FileName = IO.Path.GetFileName(_Def.ConfigurationFile)
                 .Filter = "Configuration file|*.xls;*.xlsx|All files (*.*)|*.*"
                 ' Restores the process's current directory after browsing.
