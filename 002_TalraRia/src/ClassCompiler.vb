@@ -723,7 +723,7 @@ NextRow:
             'Find the index of the lines to be checked
             Dim dtRw As DataRow           ' Used to handle rows one by one
             Dim lstColID As New List(Of Integer)
-            Dim CLCModulo As Integer = 255
+            Dim CLCModulo As Integer = iMaxColumn
 
             'Loop the column
             lColIdx = 0
@@ -737,8 +737,8 @@ NextRow:
 
                 ' First check if it is the *End* mark...
                 If String.Compare(sLineCLC, "*End*", True) = 0 Then
-                    ' CLCModulo stays at 255 when no *End* is found. Both that case and an *End*
-                    ' at column 255 or later are rejected below.
+                    ' CLCModulo stays at iMaxColumn when no *End* is found. Both that case and an
+                    ' *End* at column iMaxColumn or later are rejected below.
                     CLCModulo = lColIdx
                     Call reportToGUI(sheet.TableName, "*End* mark found in column '" & lColIdx & "'")
                     Exit For

@@ -675,8 +675,8 @@ Public Class frmMainMDIContainer
                         sConfigNotepad.StartInfo = sConfigStartInfo
                         sConfigNotepad.Start()
                     Else
-                        MessageBox.Show("The compiled file '" & sDatOutFile & "' does not exist" & Chr(13) & Chr(10) _
-                                        & Chr(13) & Chr(10) _
+                        MessageBox.Show("The compiled file '" & sDatOutFile & "' does not exist" & vbCrLf _
+                                        & vbCrLf _
                                         & "Please first compile the configuration", sDisplayName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End If
                 End If

@@ -328,9 +328,9 @@ Public Class frmProgram
     Private Sub dgvCLS_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles dgvCLS.CellValueChanged
         Try
             If Not _FormLoading Then
-                ' Column 2 is CLS_Enabled and row -1 is the header. This keeps the hidden sort
-                ' cell in step with the checkbox after each user change.
-                If e.ColumnIndex = 2 And e.RowIndex <> -1 Then
+                ' Row -1 is the header. This keeps the hidden sort cell in step with the
+                ' checkbox after each user change.
+                If e.ColumnIndex = CLS_Enabled.Index And e.RowIndex <> -1 Then
                     Dim dr As DataGridViewRow = dgvCLS.Rows(e.RowIndex)
                     If dr.Cells("CLS_Enabled").Value Then
                         dr.Cells("CLS_Enabled_Sort").Value = "1"
