@@ -1,11 +1,11 @@
 Imports System.Windows.Forms
 Imports TalraRia
 
-''' <summary>The dialogs of the main window and its tabs, shown and answered as a user would (G2, G5, G7, G8).</summary>
+''' <summary>The dialogs of the main window and its tabs, shown and answered as a user would.</summary>
 Public Class DialogTests
 
     <Fact>
-    Public Sub G2_a_new_program_is_made_from_the_chosen_library()
+    Public Sub A_new_program_is_made_from_the_chosen_library()
         Dim sNgcf As String = NewSample()
         Dim sNew As String = Path.Combine(Path.GetDirectoryName(sNgcf), "Plant.ngcf")
         Using main As frmMainMDIContainer = NewMainWindow(sNew)
@@ -25,7 +25,7 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub G5_the_chosen_workbook_is_stored_relative_to_the_program_file()
+    Public Sub The_chosen_workbook_is_stored_relative_to_the_program_file()
         Dim sNgcf As String = NewSample()
         Dim sDir As String = Path.GetDirectoryName(sNgcf)
         Dim sParent As String = Path.GetDirectoryName(sDir)
@@ -57,7 +57,7 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub G7_settings_are_stored_on_OK_and_kept_on_Cancel()
+    Public Sub Settings_are_stored_on_OK_and_kept_on_Cancel()
         Init()
         File.Delete(SettingsFile)
         Assert.True(GlobalSettings.readFromFile())
@@ -94,7 +94,7 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub G8_about_shows_name_and_version()
+    Public Sub About_shows_name_and_version()
         Init()
         Using dlg As New frmAbout
             dlg.Show()

@@ -4,7 +4,7 @@ Imports ClosedXML.Excel
 Public Class NGComp3Tests
 
     <Fact>
-    Public Sub N1_compiles_the_enabled_lines_and_writes_their_status_back()
+    Public Sub Compiles_the_enabled_lines_and_writes_their_status_back()
         Dim sNgcf As String = NewSample()
         WriteSharedSettings(1)
 
@@ -24,7 +24,7 @@ Public Class NGComp3Tests
     End Sub
 
     <Fact>
-    Public Sub N2_refusals_end_with_their_exit_codes()
+    Public Sub Refusals_end_with_their_exit_codes()
         Dim sNgcf As String = NewSample()
         Dim sHome As String = HomeOf(sNgcf)
         WriteSharedSettings(1)

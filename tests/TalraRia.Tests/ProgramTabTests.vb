@@ -1,11 +1,11 @@
 Imports System.Windows.Forms
 Imports TalraRia
 
-''' <summary>The main window with its program tabs, as a PG5 launch opens them (G1, G3, G4, G9, G11).</summary>
+''' <summary>The main window with its program tabs, as a PG5 launch opens them.</summary>
 Public Class ProgramTabTests
 
     <Fact>
-    Public Sub G1_the_tab_shows_the_program_file()
+    Public Sub The_tab_shows_the_program_file()
         Dim sNgcf As String = NewSample()
         Using main As frmMainMDIContainer = NewMainWindow(sNgcf)
             CallPrivate(main, "addProgramFileTab", sNgcf)
@@ -25,7 +25,7 @@ Public Class ProgramTabTests
     End Sub
 
     <Fact>
-    Public Sub G3_grid_edits_and_sorting_are_written_to_the_program_file_on_close()
+    Public Sub Grid_edits_and_sorting_are_written_to_the_program_file_on_close()
         Dim sNgcf As String = NewSample()
         Using main As frmMainMDIContainer = NewMainWindow(sNgcf)
             CallPrivate(main, "addProgramFileTab", sNgcf)
@@ -61,7 +61,7 @@ Public Class ProgramTabTests
     End Sub
 
     <Fact>
-    Public Sub G4_compile_applies_the_grid_and_reports_in_the_main_window()
+    Public Sub Compile_applies_the_grid_and_reports_in_the_main_window()
         Dim sNgcf As String = NewSample()
         Using main As frmMainMDIContainer = NewMainWindow(sNgcf)
             CallPrivate(main, "addProgramFileTab", sNgcf)
@@ -80,7 +80,7 @@ Public Class ProgramTabTests
     End Sub
 
     <Fact>
-    Public Sub G11_arguments_handed_on_open_another_program_file_of_the_folder_in_a_new_tab()
+    Public Sub Arguments_handed_on_open_another_program_file_of_the_folder_in_a_new_tab()
         Dim sNgcf As String = NewSample()
         Dim sOther As String = Path.Combine(Path.GetDirectoryName(sNgcf), "Other.ngcf")
         File.Copy(sNgcf, sOther)
@@ -95,7 +95,7 @@ Public Class ProgramTabTests
     End Sub
 
     <Fact>
-    Public Sub G9_help_files_are_looked_up_beside_the_program_and_the_library()
+    Public Sub Help_files_are_looked_up_beside_the_program_and_the_library()
         Dim sNgcf As String = NewSample()
         Using main As frmMainMDIContainer = NewMainWindow(sNgcf)
             CallPrivate(main, "addProgramFileTab", sNgcf)

@@ -2,7 +2,7 @@ Imports TalraRia
 
 ''' <summary>
 ''' TalraRia.exe started as PG5 (or a user) starts it, watched through its log; the window and its
-''' message boxes wait for a user, so each run is ended by the test (G10, G11, G12).
+''' message boxes wait for a user, so each run is ended by the test.
 ''' </summary>
 Public Class WindowProcessTests
 
@@ -23,7 +23,7 @@ Public Class WindowProcessTests
     End Sub
 
     <Fact>
-    Public Sub G10_cpt_encrypts_a_library_definition()
+    Public Sub The_cpt_option_encrypts_a_library_definition()
         Dim sNgcf As String = NewSample()
         Dim sNgcd As String = Path.Combine(TempRoot, "Mine.ngcd")
         File.Copy(Path.Combine(HomeOf(sNgcf), "SBC", "PG5 V2.3.1xx", "Libs", "App", "BLXDEMO.ngcd"), sNgcd, True)
@@ -42,7 +42,7 @@ Public Class WindowProcessTests
     End Sub
 
     <Fact>
-    Public Sub G11_a_second_launch_hands_its_arguments_to_the_open_window()
+    Public Sub A_second_launch_hands_its_arguments_to_the_open_window()
         Dim sNgcf As String = NewSample()
         Dim sHome As String = HomeOf(sNgcf)
         Dim sOther As String = Path.Combine(Path.GetDirectoryName(sNgcf), "Other.ngcf")
@@ -70,7 +70,7 @@ Public Class WindowProcessTests
     End Sub
 
     <Fact>
-    Public Sub G12_a_launch_outside_PG5_is_refused()
+    Public Sub A_launch_outside_PG5_is_refused()
         Init()
         WriteSharedSettings(1)
         Dim iLog As Integer = LogLength()
