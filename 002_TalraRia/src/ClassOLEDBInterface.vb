@@ -218,12 +218,12 @@ Public Class ClassOLEDBInterface
     Private Function updateColumn(ByVal sTableName As String, ByVal sColExcelName As String, ByVal values As SortedDictionary(Of Integer, String)) As Boolean
         If FileName.Length = 0 Then Return False
         Dim iCol As Integer = CInt(Val(sColExcelName.Substring(1)))
-        Dim sCol As String = If(iCol > 26, Chr(64 + (iCol - 1) \ 26), "") & Chr(65 + (iCol - 1) Mod 26)
         Using conn As New OleDbConnection(m_sConnBase & "0""")
             conn.Open()
             For Each kvp As KeyValuePair(Of Integer, String) In values
+                Dim sCell As String = ClassExcelAutomation.GetCellAddressA1(kvp.Key, iCol)
                 ' A single-cell range with HDR=NO has the one column F1.
-                Using cmd As New OleDbCommand("UPDATE [" & sTableName & "$" & sCol & kvp.Key & ":" & sCol & kvp.Key & "] SET F1 = ?", conn)
+                Using cmd As New OleDbCommand("UPDATE [" & sTableName & "$" & sCell & ":" & sCell & "] SET F1 = ?", conn)
                     cmd.Parameters.AddWithValue("@value", kvp.Value)
                     cmd.ExecuteNonQuery()
                 End Using

@@ -413,7 +413,7 @@ Public Class ClassExcelAutomation
             Return New DataSet
         End Try
     End Function
-    Private Function GetCellAddressA1(ByVal iRow As Integer, ByVal iCol As Integer) As String
+    Friend Shared Function GetCellAddressA1(ByVal iRow As Integer, ByVal iCol As Integer) As String
         ' Convert real values to an address reference
         ' numerical row value to numeric column value
         Try
